@@ -1,0 +1,11 @@
+Partial Public Class AltMediaTypeSelector
+    Inherits System.Windows.Controls.UserControl
+
+    Friend WithEvents MediaSelector2 As Global.System.Windows.Controls.UserControl
+
+    Friend WithEvents SelectorRoot As Global.System.Windows.Controls.Grid
+
+    Friend WithEvents bImages As Global.System.Windows.Controls.Button
+
+    Friend WithEvents bWMV As Global.System.Windows.Controls.Button
+End Class
