@@ -1058,8 +1058,8 @@ Partial Public Class Page
         Else
             'This canvas is fully adjusted to the space it sits in
             If Not imageGrid Is Nothing Then
-                imageGrid.Width = mainCanvas.ActualHeight
-                imageGrid.Height = mainCanvas.ActualWidth
+                imageGrid.Width = mainCanvas.ActualWidth
+                imageGrid.Height = mainCanvas.ActualHeight
             End If
 
         End If

@@ -8,6 +8,10 @@ Public Class PtzControl
 
 #Region "Constructors"
 
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
 #End Region
 
 #Region "Methods"
