@@ -889,6 +889,7 @@ Partial Public Class Page
         If (requestpostime < cams(currentcam).timestamp) Then
             'Ther are newer postions avaiable, clean this one out
             requestpostime = System.Environment.TickCount
+            gettingpos = False
             ptztimer.Start()
             Exit Sub
         End If
