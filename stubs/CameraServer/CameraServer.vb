@@ -41,11 +41,12 @@ Public Class CameraServer
     End Sub
 
     Private Sub Serve()
-        While listener.IsListening
+        While True
             Dim context As HttpListenerContext
             Try
                 context = listener.GetContext()
-            Catch ex As Exception When Not listener.IsListening
+            Catch ex As Exception
+                ' Stop closed the listener.
                 Return
             End Try
             Dim request As String = context.Request.RawUrl
