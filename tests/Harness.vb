@@ -49,6 +49,11 @@ Public Class Harness
         Next
     End Sub
 
+    ''' <summary>How often part stands in text.</summary>
+    Public Shared Function Count(text As String, part As String) As Integer
+        Return (text.Length - text.Replace(part, "").Length) \ part.Length
+    End Function
+
     Public Function Find(name As String) As FrameworkElement
         Return Plugin.Find(name)
     End Function

@@ -7,10 +7,6 @@ Imports Xunit
 ''' <summary>One test a job of jobs.md, through App as the plug-in stand-in starts it.</summary>
 Public Class JobTests
 
-    Private Shared Function Count(text As String, part As String) As Integer
-        Return (text.Length - text.Replace(part, "").Length) \ part.Length
-    End Function
-
     <Fact>
     Public Sub Job01_StartsFromInitParams()
         ' Without ServerURL the address comes from the plug-in's source; cam=x shows all cameras.
@@ -117,11 +113,11 @@ Public Class JobTests
     Public Sub Job08_LivePictureReloadsAtFpsUntilAnotherCameraOpens()
         Using h As New Harness()
             h.Run("click img_0", "wait 1000")
-            Assert.True(Count(h.Requests(), "GET /current1.jpg?size=533x400") >= 4)
+            Assert.True(Harness.Count(h.Requests(), "GET /current1.jpg?size=533x400") >= 4)
             Assert.NotNull(CType(h.Find("ImageReloading1"), Image).Source)
             h.Run("click img_2", "wait 3000")
             ' A tick already pending still fetches one frame.
-            Assert.True(Count(h.Requests(), "GET /current1.jpg") <= 1)
+            Assert.True(Harness.Count(h.Requests(), "GET /current1.jpg") <= 1)
         End Using
     End Sub
 

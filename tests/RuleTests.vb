@@ -5,10 +5,6 @@ Imports Xunit
 ''' <summary>The rules, branches and error paths that the jobs rest on.</summary>
 Public Class RuleTests
 
-    Private Shared Function Count(text As String, part As String) As Integer
-        Return (text.Length - text.Replace(part, "").Length) \ part.Length
-    End Function
-
     <Fact>
     Public Sub CamsXmlIgnoresNameCaseTakesPtOnlyForTrueAndKeepsLastCamera()
         Dim config As String = Harness.ConfigText("<camera>", "<Camera>", "</camera>", "</Camera>", "<name>", "<NAME>", "</name>", "</NAME>",
@@ -82,7 +78,7 @@ Public Class RuleTests
             h.Run("click Imager 400 100", "click img_2")
             h.Requests()
             h.Run("click img_0", "wait 3000")
-            Assert.True(Count(h.Requests(), "GET /getpos1.xml") >= 3)
+            Assert.True(Harness.Count(h.Requests(), "GET /getpos1.xml") >= 3)
         End Using
     End Sub
 
@@ -92,7 +88,7 @@ Public Class RuleTests
             h.Run("click img_0", "click Imager 0 0", "key Up", "key Left")
             Dim requests As String = h.Requests()
             Assert.Contains("GET /pos1--100,100,1" & vbLf, requests)
-            Assert.Equal(1, Count(requests, "GET /pos"))
+            Assert.Equal(1, Harness.Count(requests, "GET /pos"))
             h.Run("click Imager 270 195")
             Assert.Contains("GET /pos1-0,0,1" & vbLf, h.Requests())
             h.Run("click PanSlider 533 5", "click TiltSlider 5 400", "click ZoomSlider 5 0", "key Add", "wheel Imager 120")
@@ -100,7 +96,7 @@ Public Class RuleTests
             Assert.Contains("GET /pos1-100,0,1" & vbLf, requests)
             Assert.Contains("GET /pos1-100,-100,1" & vbLf, requests)
             Assert.Contains("GET /pos1-100,-100,5" & vbLf, requests)
-            Assert.Equal(3, Count(requests, "GET /pos"))
+            Assert.Equal(3, Harness.Count(requests, "GET /pos"))
         End Using
     End Sub
 

@@ -54,14 +54,10 @@ Namespace System.Windows.Input
     End Class
 
     Public Class Cursor
-        Friend ReadOnly Name As String
-        Friend Sub New(name As String)
-            Me.Name = name
-        End Sub
     End Class
 
     Public NotInheritable Class Cursors
-        Public Shared ReadOnly Property Hand As New Cursor("Hand")
+        Public Shared ReadOnly Property Hand As New Cursor
     End Class
 
 End Namespace

@@ -172,7 +172,7 @@ Public Class SilverlightPlugin
         sizes(element) = now
         If now.Width <> before.Width OrElse now.Height <> before.Height Then
             changed = True
-            element.RaiseSizeChanged(New SizeChangedEventArgs(before, now))
+            element.RaiseSizeChanged(New SizeChangedEventArgs)
         End If
         For Each child In element.VisualChildren().ToArray()
             Visit(child, sizes, changed)

@@ -38,15 +38,9 @@ Namespace System.Windows
     End Structure
 
     Public Structure Thickness
-        Public Property Left As Double
-        Public Property Top As Double
-        Public Property Right As Double
-        Public Property Bottom As Double
+        Private ReadOnly uniformLength As Double
         Public Sub New(uniformLength As Double)
-            Left = uniformLength
-            Top = uniformLength
-            Right = uniformLength
-            Bottom = uniformLength
+            Me.uniformLength = uniformLength
         End Sub
     End Structure
 
@@ -90,12 +84,6 @@ Namespace System.Windows
 
     Public Class SizeChangedEventArgs
         Inherits RoutedEventArgs
-        Public ReadOnly Property PreviousSize As Size
-        Public ReadOnly Property NewSize As Size
-        Friend Sub New(previousSize As Size, newSize As Size)
-            Me.PreviousSize = previousSize
-            Me.NewSize = newSize
-        End Sub
     End Class
 
     Public Class UIElement
