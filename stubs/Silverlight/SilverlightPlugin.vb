@@ -56,8 +56,10 @@ Public Class SilverlightPlugin
                 Output.WriteLine(words(0) & " " & Describe(element))
                 Run(Sub() Deliver(words, element))
             Case "key"
+                Output.WriteLine(line.Trim())
                 Run(Sub() App.RootVisual.RaiseInput("key", New KeyEventArgs([Enum].Parse(GetType(Key), words(1)))))
             Case "resize"
+                Output.WriteLine(line.Trim())
                 Width = Double.Parse(words(1))
                 Height = Double.Parse(words(2))
                 Run(Sub()
