@@ -100,19 +100,19 @@ Public Class SilverlightPlugin
                     Return
                 End If
                 Dim e As New MouseButtonEventArgs(If(words.Length > 3, New Point(Double.Parse(words(2)), Double.Parse(words(3))), New Point))
-                Dim target As FrameworkElement = element
-                While target IsNot Nothing AndAlso Not e.Handled
-                    target.RaiseInput("click", e)
-                    target = TryCast(target.Parent, FrameworkElement)
-                End While
+                Bubble(element, "click", e, Function() e.Handled)
             Case "wheel"
                 Dim e As New MouseWheelEventArgs(Integer.Parse(words(2)))
-                Dim target As FrameworkElement = element
-                While target IsNot Nothing AndAlso Not e.Handled
-                    target.RaiseInput("wheel", e)
-                    target = TryCast(target.Parent, FrameworkElement)
-                End While
+                Bubble(element, "wheel", e, Function() e.Handled)
         End Select
+    End Sub
+
+    ''' <summary>Raises the event on element and up through its parents until one handles it.</summary>
+    Private Shared Sub Bubble(element As FrameworkElement, kind As String, e As EventArgs, handled As Func(Of Boolean))
+        While element IsNot Nothing AndAlso Not handled()
+            element.RaiseInput(kind, e)
+            element = TryCast(element.Parent, FrameworkElement)
+        End While
     End Sub
 
     ''' <summary>Works queued calls and due timers until nothing is queued and no request runs.</summary>
