@@ -20,6 +20,7 @@ Partial Public Class HSlider
         HSlider_TrackBar_Visual.Width = actw
         HSlider_TrackBar.Width = actw
         HSlider_Scrubber.Width = 15
+        SetSlider(value)
     End Sub
 
     ''' <summary>
@@ -49,7 +50,7 @@ Partial Public Class HSlider
     ''' <summary>
     ''' Sets the direction of the track gradient and the offsets of its two stops.
     ''' </summary>
-    Public Sub SetGradient(BrushStart As Point, BrushEnd As Point, GradStart As Integer, GradStop As Integer)
+    Public Sub SetGradient(BrushStart As Point, BrushEnd As Point, GradStart As Double, GradStop As Double)
         Grad.StartPoint = BrushStart
         Grad.EndPoint = BrushEnd
         Start.Offset = GradStart

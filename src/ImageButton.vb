@@ -5,15 +5,16 @@ Public Class ImageButton
     Inherits Button
 
     ''' <summary>
-    ''' Reads and writes the Background dependency property, so it shares its value with Background.
+    ''' Keeps the image in an ImageBrush in the Background dependency property, so it shares its value
+    ''' with Background; another brush there gives no image.
     ''' </summary>
     Public Property BackgroundImage() As ImageSource
         Get
-            Dim result As ImageSource = CType(Me.GetValue(Control.BackgroundProperty), ImageSource)
-            Return result
+            Dim result As ImageBrush = TryCast(Me.GetValue(Control.BackgroundProperty), ImageBrush)
+            Return If(result Is Nothing, Nothing, result.ImageSource)
         End Get
         Set(ByVal value As ImageSource)
-            Me.SetValue(Control.BackgroundProperty, value)
+            Me.SetValue(Control.BackgroundProperty, New ImageBrush With {.ImageSource = value})
         End Set
     End Property
 

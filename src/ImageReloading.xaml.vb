@@ -52,7 +52,7 @@ Partial Public Class ImageReloading
 
     Public Sub New(inCam As Page.camstruc, inServerUrl As String, inwidth As Integer, inheight As Integer, fps As Double, n As String)
         Me.New()
-        cam.fps = fps
+        inCam.fps = fps
         init(inCam, inServerUrl, inwidth, inheight)
         Me.LayoutRoot.Name = n
         img1visible = False
@@ -94,7 +94,10 @@ Partial Public Class ImageReloading
 
     Public Sub Start()
         stopped = False
-        webclientImageDownloader.OpenReadAsync(New Uri(createUrl))
+        ' A download still running goes on scheduling frames itself; a pending tick is dropped so
+        ' it does not request while this download runs.
+        reloadTimer.Stop()
+        If Not webclientImageDownloader.IsBusy Then webclientImageDownloader.OpenReadAsync(New Uri(createUrl))
     End Sub
     Public Sub SetSize(width As Integer, height As Integer)
         ImageReloading1.Width = width

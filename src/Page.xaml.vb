@@ -350,7 +350,7 @@ Partial Public Class Page
             xaml = xaml + "	<Image Name=""img_" + i.ToString + """ Stretch=""Uniform"" Width=""" & tileObjs(i).width & """ Height=""" & tileObjs(i).height & """  Source=""" + abelimg + """ />" & vbCrLf
             xaml = xaml + "	</Canvas>" & vbCrLf
 
-            xaml = xaml + "	<Canvas.RenderTransform><ScaleTransform Name=""st_" + i.ToString + """ ScaleX=""" + tileObjs(i).scale.ToString + """ ScaleY=""" + tileObjs(i).scale.ToString + """ CenterX=""" + tileObjs(i).center_x.ToString + """ CenterY=""" + tileObjs(i).center_y.ToString + """/></Canvas.RenderTransform>	" & vbCrLf
+            xaml = xaml + "	<Canvas.RenderTransform><ScaleTransform Name=""st_" + i.ToString + """ ScaleX=""" + tileObjs(i).scale.ToString(Globalization.CultureInfo.InvariantCulture) + """ ScaleY=""" + tileObjs(i).scale.ToString(Globalization.CultureInfo.InvariantCulture) + """ CenterX=""" + tileObjs(i).center_x.ToString + """ CenterY=""" + tileObjs(i).center_y.ToString + """/></Canvas.RenderTransform>	" & vbCrLf
             xaml = xaml + "		</Canvas>" & vbCrLf
 
         Next
@@ -1172,13 +1172,18 @@ Partial Public Class Page
 
                         End Select
                     End If
+                Catch ex As IndexOutOfRangeException
+                    ' A field outside the camera slots (before the first camera or past the
+                    ' last slot) fails before the reader moves on, so it is skipped here.
+                    ReadMore = reader.Read
                 Catch ex As Exception
                 End Try
             End While
         End Using
 
-        ' The last used index, not a count: three cameras give 2, none gives -1.
-        activecams = currentnr
+        ' The last used index, not a count: three cameras give 2, none gives -1, and more than 21
+        ' give 20, the last slot.
+        activecams = Math.Min(currentnr, cams.Length - 1)
         'This will stash  the activecams as an variable so the tiles will repeat properly
     End Sub
 
@@ -1238,6 +1243,7 @@ Partial Public Class Page
         End If
         ' A new client each time; the WithEvents field hands the completion handler to it.
         tilerefresher = New WebClient
+        tilerefreshActive = True
 
         tilerefresher.OpenReadAsync(New Uri(tileObjs(tilerefresh).imgurl))
 
@@ -1260,6 +1266,7 @@ Partial Public Class Page
             tilerefresh += 1
             tilerefreshActive = False
         Catch ex As Exception
+            tilerefreshActive = False
         End Try
 
     End Sub
@@ -1294,13 +1301,13 @@ Partial Public Class Page
                     ' version and release come from config.xml when it has them, and are compared
                     ' as strings. The constructor defaults select the older form.
                     If (version > "3.0.2" Or release > "2009-04-06") Then
-                        source = source + "," & .zoom
+                        source = source + "," & .zoom.ToString(Globalization.CultureInfo.InvariantCulture)
                     Else
-                        source = source + "&zoom" & .camnr & "-" & .zoom
+                        source = source + "&zoom" & .camnr & "-" & .zoom.ToString(Globalization.CultureInfo.InvariantCulture)
                     End If
                 End If
             ElseIf (haszoom) Then
-                source = ServerUrl + "/zoom" & .camnr & "-" & .zoom
+                source = ServerUrl + "/zoom" & .camnr & "-" & .zoom.ToString(Globalization.CultureInfo.InvariantCulture)
             End If
         End With
         ' Assigning here detaches the previous positioner client, so only the latest command's
@@ -1529,6 +1536,7 @@ Partial Public Class Page
 
         ' The button stays available for 20 seconds; buttontimer_Tick then hides it and removes
         ' its handler.
+        If Not buttontimer Is Nothing Then buttontimer.Stop()
         buttontimer = New DispatcherTimer
         buttontimer.Interval = New TimeSpan(0, 0, 20)
         buttontimer.Start()
@@ -1543,6 +1551,7 @@ Partial Public Class Page
         imageGrid.Imagebutton.Visibility = Windows.Visibility.Visible
         ToolTipService.SetToolTip(imageGrid.Imagebutton, "Click here to switch to the Image Stream")
         imageGrid.WMVbutton.Visibility = Windows.Visibility.Collapsed
+        If Not buttontimer Is Nothing Then buttontimer.Stop()
         buttontimer = New DispatcherTimer
         buttontimer.Interval = New TimeSpan(0, 0, 20)
         buttontimer.Start()

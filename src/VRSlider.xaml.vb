@@ -22,6 +22,7 @@ Partial Public Class VRSlider
         VSlider_TrackBar.Height = newHeight
         ' Fixed thumb height, subtracted in SetSlider so the thumb stays inside the track.
         VSlider_Scrubber.Height = 15
+        SetSlider(value)
     End Sub
 
     Public Sub SetProperties(ByVal min As Double, ByVal max As Double, ByVal value As Double)
@@ -49,7 +50,7 @@ Partial Public Class VRSlider
         Canvas.SetTop(VSlider_Scrubber, heightScrubberTrack)
     End Sub
 
-    Public Sub SetGradient(ByVal BrushStart As Point, ByVal BrushEnd As Point, ByVal GradStart As Integer, ByVal GradStop As Integer)
+    Public Sub SetGradient(ByVal BrushStart As Point, ByVal BrushEnd As Point, ByVal GradStart As Double, ByVal GradStop As Double)
 
         Grad.StartPoint = BrushStart
 

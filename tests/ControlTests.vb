@@ -1,5 +1,6 @@
 Imports System.Windows
 Imports System.Windows.Controls
+Imports System.Windows.Media
 Imports System.Windows.Media.Imaging
 Imports Xunit
 
@@ -25,31 +26,39 @@ Public Class ControlTests
         Dim button As New ImageButton
         Dim picture As New BitmapImage
         button.BackgroundImage = picture
-        Assert.Same(picture, button.GetValue(Control.BackgroundProperty))
+        Assert.Same(picture, CType(button.Background, ImageBrush).ImageSource)
+        Assert.Same(picture, button.BackgroundImage)
+        button.Background = New SolidColorBrush(Colors.Red)
+        Assert.Null(button.BackgroundImage)
     End Sub
 
     <Fact>
     Public Sub SlidersPlaceClampedThumbAndSetGradient()
-        Dim pan As New HSlider
-        pan.HSlider_TrackBar.Width = 215
+        ' Values set before the first layout; the thumbs are placed once the tracks get their length.
+        Dim pan As New HSlider With {.Width = 215}
         pan.SetProperties(0, 100, 25)
+        Dim tilt As New VLSlider With {.Height = 215}
+        tilt.SetProperties(-100, 100, 0)
+        Dim zoom As New VRSlider With {.Height = 215}
+        zoom.SetProperties(-5, -1, -2)
+        Using h As New Harness()
+            h.Run()
+            For Each slider In New UserControl() {pan, tilt, zoom}
+                CType(h.Find("CanvasOne"), Canvas).Children.Add(slider)
+            Next
+            h.Run("resize 1000 600")
+        End Using
         Assert.Equal(50.0, Canvas.GetLeft(pan.HSlider_Scrubber))
         pan.SetSlider(150)
         Assert.Equal(200.0, Canvas.GetLeft(pan.HSlider_Scrubber))
         pan.SetGradient(New Point(0, 0), New Point(1, 0), 1, 0)
         Assert.Equal(1.0, pan.Grad.EndPoint.X)
         Assert.Equal(1.0, pan.Start.Offset)
-        Dim tilt As New VLSlider
-        tilt.VSlider_TrackBar.Height = 215
-        tilt.SetProperties(-100, 100, 0)
         Assert.Equal(100.0, Canvas.GetTop(tilt.VSlider_Scrubber))
         tilt.SetSlider(-500)
         Assert.Equal(0.0, Canvas.GetTop(tilt.VSlider_Scrubber))
         tilt.SetGradient(New Point(0, 0), New Point(1, 0), 0, 1)
         Assert.Equal(1.0, tilt.Stop.Offset)
-        Dim zoom As New VRSlider
-        zoom.VSlider_TrackBar.Height = 215
-        zoom.SetProperties(-5, -1, -2)
         Assert.Equal(150.0, Canvas.GetTop(zoom.VSlider_Scrubber))
         zoom.SetSlider(0)
         Assert.Equal(200.0, Canvas.GetTop(zoom.VSlider_Scrubber))

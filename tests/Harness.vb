@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
@@ -19,9 +20,13 @@ Public Class Harness
     Public ReadOnly ServerLog As New StringWriter
     Public ReadOnly Output As New StringWriter
     Public ReadOnly Plugin As SilverlightPlugin
+    Private ReadOnly formerCulture As CultureInfo = CultureInfo.CurrentCulture
 
-    ''' <summary>"{url}" in initParams stands for the server's address.</summary>
-    Public Sub New(Optional initParams As String = "", Optional config As String = Nothing, Optional width As Double = 1000, Optional height As Double = 600)
+    ''' <summary>
+    ''' "{url}" in initParams stands for the server's address; culture is the browser's, until Dispose.
+    ''' </summary>
+    Public Sub New(Optional initParams As String = "", Optional config As String = Nothing, Optional width As Double = 1000, Optional height As Double = 600, Optional culture As String = Nothing)
+        If culture IsNot Nothing Then CultureInfo.CurrentCulture = New CultureInfo(culture)
         Dim probe As New TcpListener(IPAddress.Loopback, 0)
         probe.Start()
         Url = "http://127.0.0.1:" & CType(probe.LocalEndpoint, IPEndPoint).Port
@@ -76,5 +81,6 @@ Public Class Harness
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Server.Stop()
+        CultureInfo.CurrentCulture = formerCulture
     End Sub
 End Class

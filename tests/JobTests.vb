@@ -40,11 +40,20 @@ Public Class JobTests
             Assert.Equal("Garden", h.Status)
             Assert.Null(h.Find("img_3"))
         End Using
+        ' A field before the first camera is skipped, and so is every camera past the 21st slot.
+        Dim more As String = String.Concat(Enumerable.Repeat("<camera><number>9</number><width>320</width><height>240</height><fps>1</fps><pan>0</pan><tilt>0</tilt><zoom>1</zoom></camera>", 19))
+        Using h As New Harness(config:=Harness.ConfigText("</release>", "</release><name>Site</name>", "</config>", more & "</config>"))
+            h.Run("enter img_0")
+            Assert.Equal("Entrance", h.Status)
+            Assert.NotNull(h.Find("img_20"))
+            Assert.Null(h.Find("img_21"))
+        End Using
     End Sub
 
     <Fact>
     Public Sub Job04_OverviewShowsCentredTileStripIntroAndGreyBar()
-        Using h As New Harness()
+        ' A browser culture with a decimal comma still gives the odd tiles their 1.1 scale.
+        Using h As New Harness(culture:="de-DE")
             h.Run()
             Dim strip As FrameworkElement = h.Find("tilesHolder")
             ' Three slots of 142 less the last gap: 404 wide, centred in 1000.
@@ -118,6 +127,10 @@ Public Class JobTests
             h.Run("click img_2", "wait 3000")
             ' A tick already pending still fetches one frame.
             Assert.True(Harness.Count(h.Requests(), "GET /current1.jpg") <= 1)
+            ' A frame rate handed to the control is the one it reloads at.
+            Dim live As New ImageReloading(New Page.camstruc With {.camnr = 9}, h.Url, 320, 240, 5, "img_9")
+            h.Run("wait 1000")
+            Assert.True(Harness.Count(h.Requests(), "GET /current9.jpg") >= 4)
         End Using
     End Sub
 
@@ -177,7 +190,8 @@ Public Class JobTests
 
     <Fact>
     Public Sub Job13_WheelZoomsFivePercentAClick()
-        Using h As New Harness()
+        ' The zoom is sent with a decimal point whatever the browser's culture.
+        Using h As New Harness(culture:="de-DE")
             h.Run("click img_0", "wheel Imager 240")
             Assert.Contains("GET /pos1-0,0,1.4" & vbLf, h.Requests())
             Assert.Equal(346.0, Canvas.GetTop(CType(h.Find("ZoomSlider"), VRSlider).VSlider_Scrubber))

@@ -38,6 +38,11 @@ Namespace System.Windows.Media
         End Sub
     End Class
 
+    Public Class ImageBrush
+        Inherits Brush
+        Public Property ImageSource As ImageSource
+    End Class
+
     Public Class GradientStop
         Inherits DependencyObject
         Public Property Color As Color
