@@ -5,24 +5,24 @@
 Public Class MouseWheelEventArgs
     Inherits EventArgs
 
-    Private delta_Renamed As Double
-    Private handled_Renamed As Boolean
+    Private _delta As Double
+    Private _handled As Boolean
     Public Sub New(ByVal delta As Double)
         MyBase.New()
-        Me.handled_Renamed = False
-        Me.delta_Renamed = delta
+        Me._handled = False
+        Me._delta = delta
     End Sub
     Public ReadOnly Property Delta() As Double
         Get
-            Return delta_Renamed
+            Return _delta
         End Get
     End Property
     Public Property Handled() As Boolean
         Get
-            Return handled_Renamed
+            Return _handled
         End Get
         Set(ByVal Value As Boolean)
-            handled_Renamed = Value
+            _handled = Value
         End Set
     End Property
 
