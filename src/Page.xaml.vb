@@ -258,27 +258,27 @@ Partial Public Class Page
         'Change here to align them in another ways scale, move etc
         ReDim tileObjs(activecams)
         Dim incvalue As Integer
-        Dim ztaahler As Integer = 0   'Align z-order
+        Dim tile_z As Integer = 0   'Align z-order
 
         Dim tile_width As Integer = 120     'start tile width
         Dim tile_height As Integer = ImageHeight  ' start tile height
         Dim startscale As Double = 1       'startscale (90% from end scale (incvalue) )
         Dim tempx As Integer = 0  'start between tiles
         Dim tempy As Integer = 0  'start top 
-        Dim zaahler As Integer = 22
+        Dim tile_gap As Integer = 22
         Dim scaler As Double = 1
 
         'This figured our, if the tiles fit nicely on x-axis or if they need to be scaled down
-        If (((2 + activecams) * (tile_width + zaahler)) > Me.ActualWidth) Then
+        If (((2 + activecams) * (tile_width + tile_gap)) > Me.ActualWidth) Then
             ' Shrinks the tiles only when activecams + 2 slots would not fit. Example: ActualWidth
             ' 1000 and activecams 6 give 8 * 142 = 1136 > 1000, so scaler = 1000 / 142 / 8, about
             ' 0.88.
-            scaler = ((Me.ActualWidth / (tile_width + zaahler)) / (2 + activecams))
+            scaler = ((Me.ActualWidth / (tile_width + tile_gap)) / (2 + activecams))
         End If
         For i As Integer = 0 To activecams
             tileObjs(i).x = tempx 'set current x pos
             tileObjs(i).y = tempy  'set current y pos
-            tileObjs(i).z = ztaahler 'Set current z-order
+            tileObjs(i).z = tile_z 'Set current z-order
             ' Double to Integer rounds here: 120 * 0.88 = 105.6 becomes 106.
             tileObjs(i).width = tile_width * scaler 'Since we now need to keeep the proportions, the width is Height/historicheight * historicwidth
             ' Height keeps the camera's aspect ratio. A 320x240 camera at scaler 0.88 gives 105.6
@@ -295,18 +295,16 @@ Partial Public Class Page
             ' tile gets z activecams.
             If i / 2 = CInt(i / 2) Then
                 'We ar in even layer, so we increment current position and do second next tile at that position
-                ztaahler = activecams 'Set z-order for this cam
+                tile_z = activecams 'Set z-order for this cam
                 ' Both branches advance x by the same 142 * scaler, so at scaler 1 the tiles sit
                 ' at x = 0, 142, 284 and so on.
-                incvalue = tempx + tile_width * startscale * scaler + (zaahler * scaler)  'The y where the second next obj should be placed
+                incvalue = tempx + tile_width * startscale * scaler + (tile_gap * scaler)  'The y where the second next obj should be placed
                 startscale = startscale + 0.1 'naechster scale faktor
                 tempx = incvalue 'set starting X=y of place we start objekt two
             Else
                 'We ar in odd Layer so we only decrement
-                ztaahler += 1
-                ztaahler -= 1
                 startscale -= 0.1 'naechster scale faktor
-                incvalue = tempx + (tile_width * startscale * scaler) + (zaahler * scaler)  'calc next incvalue
+                incvalue = tempx + (tile_width * startscale * scaler) + (tile_gap * scaler)  'calc next incvalue
                 tempx = incvalue
             End If
         Next
@@ -1401,7 +1399,7 @@ Partial Public Class Page
                 cams(cc).height = ((cams(cc).imageheight / cams(cc).imagewidth) * cams(cc).width)
 
             End If
-            Dim tmphliste As Integer = cams(cc).height 'After fixing width, stash height tomporary so we can compare it after firxing our height
+            Dim fittedheight As Integer = cams(cc).height 'After fixing width, stash height tomporary so we can compare it after firxing our height
 
             ' The image plus the 80-pixel strip must fit in 4/5 of the height: 600 gives 480, so
             ' 435 shrinks to 400 and width becomes 640 / 480 * 400, about 533.
@@ -1411,7 +1409,7 @@ Partial Public Class Page
 
 
             ' If the height was changed, adjust the width to keep the proportions
-            If (cams(cc).height <> tmphliste) Then
+            If (cams(cc).height <> fittedheight) Then
                 cams(cc).width = ((cams(cc).imagewidth / cams(cc).imageheight) * cams(cc).height)
 
             End If
