@@ -318,7 +318,6 @@ Partial Public Class Page
     ''' after the first underscore.
     ''' </summary>
     Public Sub initTiles()
-        Dim st As Object
         ' Left is computed once from the current width; Page_SizeChanged moves only the strip's
         ' top.
         Dim xaml As String = "<Canvas xmlns=""http://schemas.microsoft.com/client/2007"" Name=""tilesHolder"" Canvas.Left=""" & CInt(Me.ActualWidth / 2 - (tile_holder_width / 2)) & """ Canvas.Top=""350"">" & vbCrLf
@@ -355,10 +354,9 @@ Partial Public Class Page
         xaml = xaml + "</Canvas>"
 
         'Setup our XAML into an Object
-        st = XamlReader.Load(xaml)
         ' The loaded fragment has its own name scope, so the names are looked up on tilesholder,
         ' not on the page.
-        tilesholder = st
+        tilesholder = XamlReader.Load(xaml)
 
 
         'Setup the event Handlers for the image we have just added to the Tilesholder
@@ -793,7 +791,6 @@ Partial Public Class Page
                 tmptextblock.BorderThickness = New Thickness(0)
                 tmptextblock.TextAlignment = TextAlignment.Left
                 tmptextblock.Foreground = New SolidColorBrush(Colors.Black)
-                tmptextblock.Background = New SolidColorBrush(Colors.Transparent)
                 imageGrid.LayoutRoot.Children.Add(tmptextblock)
                 Grid.SetRow(tmptextblock, 3)
                 Grid.SetColumn(tmptextblock, 1)
@@ -937,25 +934,18 @@ Partial Public Class Page
         End Try
 
         If Not imageGrid Is Nothing Then
-            Dim zoomobj As Object = imageGrid.FindName("ZoomSlider")
+            Dim slider As Object = imageGrid.FindName("ZoomSlider")
             If Not ismoving Then
-                If (Not zoomobj Is Nothing) Then
-                    Dim mysldr As VRSlider
-                    mysldr = zoomobj
-
-                    mysldr.SetSlider(-cams(currentcam).zoom)
+                If (Not slider Is Nothing) Then
+                    DirectCast(slider, VRSlider).SetSlider(-cams(currentcam).zoom)
                 End If
-                zoomobj = imageGrid.FindName("TiltSlider")
-                If (Not zoomobj Is Nothing) Then
-                    Dim mysldr As VLSlider
-                    mysldr = zoomobj
-                    mysldr.SetSlider(-cams(currentcam).tilt)
+                slider = imageGrid.FindName("TiltSlider")
+                If (Not slider Is Nothing) Then
+                    DirectCast(slider, VLSlider).SetSlider(-cams(currentcam).tilt)
                 End If
-                zoomobj = imageGrid.FindName("PanSlider")
-                If (Not zoomobj Is Nothing) Then
-                    Dim mysldr As HSlider
-                    mysldr = zoomobj
-                    mysldr.SetSlider(cams(currentcam).pan)
+                slider = imageGrid.FindName("PanSlider")
+                If (Not slider Is Nothing) Then
+                    DirectCast(slider, HSlider).SetSlider(cams(currentcam).pan)
                 End If
 
             End If
@@ -1065,10 +1055,9 @@ Partial Public Class Page
 
         'We need to redo our sliders for horizontal aling cams in case different window sizes
         If currentcam > -1 Then
-            Dim tmpsize As Size
             ' Called for its effect on the image control's size. The returned size is dropped, so
             ' the sliders keep their length.
-            tmpsize = fixGridSize(currentcam)
+            fixGridSize(currentcam)
         End If
     End Sub
 
@@ -1092,14 +1081,10 @@ Partial Public Class Page
     Public Sub getCamsXML(ByVal t As String)
         Dim currentnr As Integer = -1
         Dim ReadMore, newSection As Boolean
-        Dim mytext As String
         newSection = True
         ReadMore = True
         ' Throws on malformed XML; the caller reports it.
         Dim xdoc As XDocument = XDocument.Parse(t)
-        Dim xmlStr As New StringBuilder
-        xmlStr.Append(xdoc)
-        mytext = xmlStr.ToString
 
         ' Create an XmlReader
         Using reader As XmlReader = xdoc.CreateReader()
@@ -1108,8 +1093,6 @@ Partial Public Class Page
             ' move past their element, so they do not call Read.
             While ReadMore
                 Try
-                    mytext = reader.LocalName()
-
                     If newSection = True Then
                         Select Case reader.NodeType
                             Case XmlNodeType.Element, XmlNodeType.Text
@@ -1165,7 +1148,6 @@ Partial Public Class Page
                                 End Select
                             Case Else
                                 'any other node is skipped
-                                mytext = reader.NodeType.ToString
                                 ReadMore = reader.Read
 
                         End Select
@@ -1464,9 +1446,7 @@ Partial Public Class Page
 
         End If
 
-        Dim thissize As Size = New Size(newwidth, newheight)
-
-        Return thissize
+        Return New Size(newwidth, newheight)
 
     End Function
 
@@ -1482,7 +1462,7 @@ Partial Public Class Page
 
         fadeAnimation.Duration = fadeDuration
         introstoryboard.Duration = fadeDuration
-        introstoryboard.Children.Add((DirectCast(fadeAnimation, Timeline)))
+        introstoryboard.Children.Add(fadeAnimation)
         Storyboard.SetTarget(fadeAnimation, introControl)
         Storyboard.SetTargetProperty(fadeAnimation, New PropertyPath("(Opacity)"))
 
@@ -1490,7 +1470,7 @@ Partial Public Class Page
         fadeAnimation.To = 0
 
         ' Keep the storyboard in the resources of the canvas
-        CanvasOne.Resources.Add("Animation", DirectCast(introstoryboard, Storyboard))
+        CanvasOne.Resources.Add("Animation", introstoryboard)
 
         ' Start the animation
         introstoryboard.Begin()
@@ -1507,7 +1487,7 @@ Partial Public Class Page
 
         fadeAnimation.Duration = fadeDuration
         introstoryboard.Duration = fadeDuration
-        introstoryboard.Children.Add((DirectCast(fadeAnimation, Timeline)))
+        introstoryboard.Children.Add(fadeAnimation)
         Storyboard.SetTarget(fadeAnimation, o)
         Storyboard.SetTargetProperty(fadeAnimation, New PropertyPath("(Opacity)"))
 
@@ -1515,7 +1495,7 @@ Partial Public Class Page
         fadeAnimation.To = 0
 
         ' Keep the storyboard in the resources of the canvas
-        CanvasOne.Resources.Add("Animation" + o.name.ToString, DirectCast(introstoryboard, Storyboard))
+        CanvasOne.Resources.Add("Animation" + o.name.ToString, introstoryboard)
 
         ' Start the animation
         introstoryboard.Begin()
