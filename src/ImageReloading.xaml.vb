@@ -71,8 +71,8 @@ Partial Public Class ImageReloading
         pgServerURL = inServerUrl
 
         ' The frame rate has a floor of 0.05, so frames are at most 20 seconds apart. Example: 5
-        ' fps gives 10000000 / 5 = 2000000 ticks, or 0.2 seconds.
-        delta = 10000000 / Math.Max(cam.fps, 0.05)
+        ' fps gives TicksPerSecond / 5 = 2000000 ticks, or 0.2 seconds.
+        delta = TimeSpan.TicksPerSecond / Math.Max(cam.fps, 0.05)
         webclientImageDownloader.OpenReadAsync(New Uri(createUrl))
         ImageReloading1.Width = imageWidth
         ImageReloading1.Height = imageHeight
@@ -110,7 +110,7 @@ Partial Public Class ImageReloading
             Dim newImage As BitmapImage = New BitmapImage()
             ' e.Result throws if the download failed. That frame is then skipped, but the next one
             ' is still scheduled below.
-            newImage.SetSource((e.Result))
+            newImage.SetSource(e.Result)
             ' The old picture moves to the back image and the front image is made transparent
             ' before it gets the new source, so the fade starts from nothing.
             ImageReloading2.Source = ImageReloading1.Source
@@ -185,7 +185,7 @@ Partial Public Class ImageReloading
 
     Public Sub InitStoryBoards()
         ' The fade lasts half a frame, at most one second; at 5 fps that is 0.1 seconds.
-        Dim tspan As New TimeSpan(Math.Min(10000000, delta / 2))
+        Dim tspan As New TimeSpan(Math.Min(TimeSpan.TicksPerSecond, delta / 2))
         Dim duration As New Duration(tspan)
         Dim da1 As New DoubleAnimation()
         da1.Duration = duration
