@@ -7,7 +7,6 @@ Imports System.Windows.Media
 ''' </summary>
 Public Class CenterTextBox
     Inherits TextBox
-    Private shadow As TextBox
 
     Public Sub New()
         MyBase.New()
